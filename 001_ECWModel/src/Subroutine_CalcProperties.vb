@@ -1,7 +1,7 @@
 Module Subroutine_CalcProperties
     ''' <summary>
     ''' N says what M is: 1 wet bulb, 2 dewpoint, 3 humidity ratio in grains/lb (lb/lb times 7000),
-    ''' anything else an RH fraction. Enthalpy always comes from the resolved DP.
+    ''' anything else an RH in percent. Enthalpy always comes from the resolved DP.
     ''' </summary>
     Public Sub CalcProperties(ByVal T As Double, ByVal M As Double, ByVal alt As Double, ByVal N As Double, _
                               ByRef WB As Double, ByRef DP As Double, ByRef W As Double, ByRef RH As Double, ByRef h As Double)

@@ -37,8 +37,8 @@ Module Subroutine_EATRCalc
 
                 Do Until CDbl(Fields(0)) = DeltaP
                     Fields = LineInput(1).Split(","c)
-                    EATRValue = CDbl(Fields(Column))
                 Loop
+                EATRValue = CDbl(Fields(Column))
 
                 EATR = Format(Math.Round(EATRValue, 1), "")
 

@@ -1,0 +1,44 @@
+// Does a COM client's part: creates the helper and uses it only through IManagedInterface.
+using System;
+using ECWModelHelper;
+
+IManagedInterface ecw = new CECWModelHelper();
+ecw.setHUMunits("%RH");
+ecw.setToa(95);
+ecw.setHUMoa(50);
+ecw.setTra(75);
+ecw.setHUMra(50);
+ecw.setVprocess(2000);
+ecw.setVreturn(2000);
+ecw.setPoa(0);
+ecw.setPra(-2);
+ecw.setPurge(false);
+ecw.CalcEnth();
+
+Console.WriteLine($"Tsa = {ecw.getTsa()}");
+Console.WriteLine($"HUMsa = {ecw.getHUMsa()}");
+Console.WriteLine($"Tea = {ecw.getTea()}");
+Console.WriteLine($"HUMea = {ecw.getHUMea()}");
+Console.WriteLine($"PurgeAngle = {ecw.getPurgeAngle()}");
+Console.WriteLine($"Vpurge = {ecw.getVpurge()}");
+Console.WriteLine($"Voa = {ecw.getVoa()}");
+Console.WriteLine($"Voaa = {ecw.getVoaa()}");
+Console.WriteLine($"Vsa = {ecw.getVsa()}");
+Console.WriteLine($"Vsaa = {ecw.getVsaa()}");
+Console.WriteLine($"Vra = {ecw.getVra()}");
+Console.WriteLine($"Vraa = {ecw.getVraa()}");
+Console.WriteLine($"Vea = {ecw.getVea()}");
+Console.WriteLine($"Veaa = {ecw.getVeaa()}");
+Console.WriteLine($"dPsa = {ecw.getdPsa()}");
+Console.WriteLine($"dPra = {ecw.getdPra()}");
+Console.WriteLine($"Diffpres = {ecw.getDiffpres()}");
+Console.WriteLine($"EATR = {ecw.getEATR()}");
+Console.WriteLine($"OACF = {ecw.getOACF()}");
+Console.WriteLine($"VelocityOA = {ecw.getVelocityOA()}");
+Console.WriteLine($"VelocityEA = {ecw.getVelocityEA()}");
+Console.WriteLine($"EffSens = {ecw.getEffSens()}");
+Console.WriteLine($"EffLate = {ecw.getEffLate()}");
+Console.WriteLine($"EffTotal = {ecw.getEffTotal()}");
+Console.WriteLine($"RecTotal = {ecw.getRecTotal()}");
+Console.WriteLine($"Certified = {ecw.getCertified()}");
+Console.WriteLine($"Version = {ecw.getVersion()}");
