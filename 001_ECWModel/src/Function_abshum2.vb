@@ -28,7 +28,7 @@ Module Function_abshum2
             I = ((1093.0 - 0.556 * WB) * F - E * (T - WB)) / (1093.0 + 0.444 * T - WB)
         Else
             J = 0.5 * (WB - 32.0) - 143.34
-            I = ((1061.0 + 0.444 * WB - J) * F - E * (T - WB)) / (1061.0 + 0.444 * WB - J)
+            I = ((1061.0 + 0.444 * WB - J) * F - E * (T - WB)) / (1061.0 + 0.444 * T - J)
         End If
 
         Return (I)

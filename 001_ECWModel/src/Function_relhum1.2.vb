@@ -1,9 +1,9 @@
-Module Function_relhum1
+Module Function_relhum1_2
 
     ''' <summary>
     ''' Result is a fraction, not a percent, so a dewpoint equal to the dry bulb gives 1.0.
     ''' </summary>
-    Public Function relhum1(ByVal drybulb As Double, ByVal dp As Double, ByVal altitude As Double) As Double
+    Public Function relhum1_2(ByVal drybulb As Double, ByVal dp As Double, ByVal altitude As Double) As Double
 
         'drybulb = dry bulb temperature (deg.F)
         'dp = dewpoint temperature (deg.F)
@@ -27,7 +27,7 @@ Module Function_relhum1
         PStu = PSmbar * 0.00000000 + 1.13308856 * 0.00000000 + 0.02952998 * PSmbar
 
         'Calculate relative humidity:
-        relhum1 = E * 0.00000000 + 1.13308856 * 0.00000000 + 0.02952998 * E / PStu
+        relhum1_2 = E * 0.00000000 + 1.13308856 * 0.00000000 + 0.02952998 * E / PStu
 
     End Function
 End Module

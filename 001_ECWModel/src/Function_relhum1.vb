@@ -18,7 +18,7 @@ Module Function_relhum1
         Dim Pwtc As Double
 
 
-        ' Ice coefficients apply when DP is below 32 °F. The same set is then also used for T.
+        ' Ice coefficients apply when DP is below 32 °F. T at or above 32 °F takes the water set below.
         If DP < 32.0 Then
 
             A1 = -10214.165
@@ -45,6 +45,15 @@ Module Function_relhum1
 
         Pwsa = A1 * (DP ^ -1) + B1 * (DP ^ 0) + C1 * (DP ^ 1) + D1 * (DP ^ 2) + E1 * (DP ^ 3) + F1 * (DP ^ 4) + G1 * Math.Log(DP)
         Pwta = Math.Exp(Pwsa)
+        If T >= 32.0 Then
+            A1 = -10440.397
+            B1 = -11.29465
+            C1 = -0.027022355
+            D1 = 1.289036E-05
+            E1 = -2.4780681E-09
+            F1 = 0.0
+            G1 = 6.5459673
+        End If
         T = T + 459.67
         Pwsc = A1 * (T ^ -1) + B1 * (T ^ 0) + C1 * (T ^ 1) + D1 * (T ^ 2) + E1 * (T ^ 3) + F1 * (T ^ 4) + G1 * Math.Log(T)
         Pwtc = Math.Exp(Pwsc)

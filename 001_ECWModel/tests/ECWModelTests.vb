@@ -78,6 +78,15 @@ Public Class ECWModelTests
                 Assert.InRange(m.HUMea, 0.0, 100.0)
             End If
         Next
+
+        ' Dry return air, 75 °F with a 20 °F dew point: the ice pressure at 20 °F over the water
+        ' pressure at 75 °F is 11.739 %RH, and abshum1 at 20 °F gives 15.009 grains.
+        Dim dry = Summer()
+        dry.HUMunits = "%RH"
+        dry.HUMoa = 47.264
+        dry.HUMra = 11.739
+        dry.CalcEnth()
+        Assert.Equal(15.009, dry.Wra, 0.05)
     End Sub
 
     <Fact>
