@@ -108,10 +108,10 @@ Public Class ECWModel
         Dim PoaAlt As Double
         Dim PraAlt As Double
         Dim WheelDensity As Double
-        Dim vBarOA As Double
-        Dim vbarTRa As Double
+        Dim RhoBarOA As Double
+        Dim RhoBarRA As Double
         Dim RhoBarSA As Double
-        Dim RHObjEA As Double
+        Dim RhoBarEA As Double
         Dim Vbar As Double
         Dim PurgeFraction As Double = 0
         Dim WetBulbOA As Double
@@ -191,8 +191,8 @@ Public Class ECWModel
 
         ' These hold density1 results in lb/ft³. The factor 0.075 / density converts standard flow
         ' to actual flow. For example, a density of 0.0725 turns 2000 scfm into about 2069 acfm.
-        vBarOA = density1(Toa, Woa / 7000, alt)
-        vbarTRa = density1(Tra, Wra / 7000, alt)
+        RhoBarOA = density1(Toa, Woa / 7000, alt)
+        RhoBarRA = density1(Tra, Wra / 7000, alt)
 
         ' Outdoor modes take Vprocess as outside air, so supply = outside − purge. Supply modes
         ' take Vprocess as supply, so outside = supply + purge. Exhaust is always return + purge.
@@ -206,7 +206,7 @@ Public Class ECWModel
                 Throw New Exception("A flowrate(scfm) of zero for the Return Air stream is not allowed.")
             End If
 
-            Vraa = Vra * (0.075 / vbarTRa)
+            Vraa = Vra * (0.075 / RhoBarRA)
 
             'Outside Air
             Voa = Vprocess
@@ -215,7 +215,7 @@ Public Class ECWModel
                 Throw New Exception("A flowrate(scfm) of zero for the Outside Air stream is not allowed.")
             End If
 
-            Voaa = Voa * (0.075 / vBarOA)
+            Voaa = Voa * (0.075 / RhoBarOA)
 
             'Supply Air
             Vsa = Voa - Vpurge
@@ -232,7 +232,7 @@ Public Class ECWModel
                 Throw New Exception("A flowrate(scfm) of zero for the Return Air stream is not allowed.")
             End If
 
-            Vraa = Vra * (0.075 / vbarTRa)
+            Vraa = Vra * (0.075 / RhoBarRA)
 
             'Supply Air
             Vsa = Vprocess
@@ -243,7 +243,7 @@ Public Class ECWModel
 
             'Outside Air
             Voa = Vsa + Vpurge
-            Voaa = Voa * (0.075 / vBarOA)
+            Voaa = Voa * (0.075 / RhoBarOA)
 
             'Exhaust Air
             Vea = Vra + Vpurge
@@ -257,7 +257,7 @@ Public Class ECWModel
                 Throw New Exception("A flowrate(acfm) of zero for the Return Air stream is not allowed.")
             End If
 
-            Vra = Vraa * (vbarTRa / 0.075)
+            Vra = Vraa * (RhoBarRA / 0.075)
 
             'Outside Air
             Voaa = Vprocess
@@ -266,7 +266,7 @@ Public Class ECWModel
                 Throw New Exception("A flowrate(acfm) of zero for the Outside Air stream is not allowed.")
             End If
 
-            Voa = Voaa * (vBarOA / 0.075)
+            Voa = Voaa * (RhoBarOA / 0.075)
 
             'Supply Air
             Vsa = Voa - Vpurge
@@ -282,7 +282,7 @@ Public Class ECWModel
                 Throw New Exception("A flowrate(acfm) of zero for the Return Air stream is not allowed.")
             End If
 
-            Vra = Vraa * (vbarTRa / 0.075)
+            Vra = Vraa * (RhoBarRA / 0.075)
 
             'Supply Air
             Vsaa = Vprocess
@@ -326,14 +326,14 @@ Public Class ECWModel
             Call ECWCalc(WheelDensity)
 
             'Create flowrates based on density
-            RHObjEA = density1(Tea, Wea / 7000, alt)
-            Veaa = Vea * (0.075 / RHObjEA)
+            RhoBarEA = density1(Tea, Wea / 7000, alt)
+            Veaa = Vea * (0.075 / RhoBarEA)
             RhoBarSA = density1(Tsa, Wsa / 7000, alt)
             If SupplyAct = False Then Vsaa = Vsa * (0.075 / RhoBarSA)
             If SupplyAct = True Then
                 Vsa = Vsaa * (density1(Tsa, Wsa / 7000, alt) / 0.075)
                 Voa = Vsa + Vpurge
-                Voaa = Voa * (0.075 / vBarOA)
+                Voaa = Voa * (0.075 / RhoBarOA)
             End If
 
         Next i
@@ -374,7 +374,7 @@ Public Class ECWModel
             End If
 
             Vsaa = Vsa * (0.075 / RhoBarSA)
-            Veaa = Vea * (0.075 / RHObjEA)
+            Veaa = Vea * (0.075 / RhoBarEA)
 
         ElseIf SupplyStd = True Then
 
@@ -387,8 +387,8 @@ Public Class ECWModel
                 'No AC adjustment needed
             End If
 
-            Voaa = Voa * (0.075 / vBarOA)
-            Veaa = Vea * (0.075 / RHObjEA)
+            Voaa = Voa * (0.075 / RhoBarOA)
+            Veaa = Vea * (0.075 / RhoBarEA)
 
         ElseIf OutdoorAct = True Then
 
@@ -402,7 +402,7 @@ Public Class ECWModel
             End If
 
             Vsaa = Vsa * (0.075 / RhoBarSA)
-            Veaa = Vea * (0.075 / RHObjEA)
+            Veaa = Vea * (0.075 / RhoBarEA)
 
         ElseIf SupplyAct = True Then
 
@@ -416,8 +416,8 @@ Public Class ECWModel
                 'No AC adjustment needed
             End If
 
-            Voaa = Voa * (0.075 / vBarOA)
-            Veaa = Vea * (0.075 / RHObjEA)
+            Voaa = Voa * (0.075 / RhoBarOA)
+            Veaa = Vea * (0.075 / RhoBarEA)
 
         End If
 
