@@ -305,22 +305,22 @@ Public Class ECWModel
 
         ' Only SupplyAct needs repeated passes, because its supply density depends on Tsa and Wsa,
         ' which in turn depend on the flows.
-        Dim Loop_Index As Integer
+        Dim Passes As Integer
         If OutdoorStd = True Then
-            Loop_Index = 1
+            Passes = 1
 
         ElseIf SupplyStd = True Then
-            Loop_Index = 1
+            Passes = 1
 
         ElseIf OutdoorAct = True Then
-            Loop_Index = 1
+            Passes = 1
 
         ElseIf SupplyAct = True Then
-            Loop_Index = 15
+            Passes = 15
 
         End If
 
-        For i = 1 To Loop_Index
+        For i = 1 To Passes
 
 
             Call ECWCalc(WheelDensity)
