@@ -293,7 +293,7 @@ Public Class ECWModel
 
             ' Supply conditions are unknown until ECWCalc runs, so a fixed starting state sets the
             ' first density. The loop below refines it.
-            Vsa = Vsaa * (density1(80, 0.012857142857142857, alt) / 0.075)
+            Vsa = Vsaa * (density1(80, 90 / 7000, alt) / 0.075)
 
             'Outside Air
             Voa = Vsa + Vpurge
@@ -613,7 +613,7 @@ Public Class ECWModel
 
         ' Total effectiveness weights grains against degrees. The denominator is zero when outside
         ' and return air have equal temperature and moisture.
-        EunbalT = Vsa / MinDot * ((Math.Abs(Tsa - Toa)) * 0.24 + (Math.Abs(Wsa - Woa) * 0.15142857142857144)) / ((Math.Abs(Toa - Tra)) * 0.24 + (Math.Abs(Woa - Wra) * 0.15142857142857144))
+        EunbalT = Vsa / MinDot * ((Math.Abs(Tsa - Toa)) * 0.24 + (Math.Abs(Wsa - Woa) * (1060 / 7000))) / ((Math.Abs(Toa - Tra)) * 0.24 + (Math.Abs(Woa - Wra) * (1060 / 7000)))
 
         ' Purge air at the supply state feeds the exhaust, so the supply value appears on both
         ' sides and Cond solves for it. SEWSelect leaves EunbalL at 0 here, so Wsa comes back as
