@@ -27,11 +27,7 @@ namespace ECWModelHelper
         void setWhlDiam(double WhlDiam);
         void setHbDiam(double HbDiam);
         void setWhlDepth(double WhlDepth);
-        /// <summary>
-        /// The parameter is named HUMunits here but the implementation forwards it to ECW.Flute, so
-        /// the value is the flute selection, not humidity units.
-        /// </summary>
-        void setFlute(string HUMunits);
+        void setFlute(string Flute);
         void setSupplyStd(bool  SupplyStd);
         void setOutdoorStd(bool OutdoorStd);
         void setOutdoorAct(bool OutdoorAct);
