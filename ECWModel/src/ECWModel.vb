@@ -115,11 +115,11 @@ Public Class ECWModel
         Dim Vbar As Double
         Dim PurgeFraction As Double = 0
         Dim WetBulbOA As Double
-        Dim DewPointOA
+        Dim DewPointOA As Double
         Dim RelHumOA As Double
         Dim EnthalpyOA As Double
         Dim WetBulbRA As Double
-        Dim DewPointRA
+        Dim DewPointRA As Double
         Dim RelHumRA As Double
         Dim EnthalpyRA As Double
 
