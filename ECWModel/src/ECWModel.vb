@@ -682,14 +682,14 @@ Public Class ECWModel
 
     End Function
 
-    Private Function Eunbal(ByVal NTU, ByVal Z) As Double
+    Private Function Eunbal(ByVal NTU As Double, ByVal Z As Double) As Double
 
         ' Counterflow effectiveness for capacity ratio Z.
         Eunbal = (1.0 - Math.Exp(-NTU * (1 - Z))) / (1 - (Z * Math.Exp(-NTU * (1 - Z))))
 
     End Function
 
-    Private Function EAdj(ByVal NTU, ByVal MR) As Double
+    Private Function EAdj(ByVal NTU As Double, ByVal MR As Double) As Double
 
         ' Scales NTU by MR / (1 + MR), then returns it in effectiveness form, between 0 and 1 for
         ' positive inputs.
